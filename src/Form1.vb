@@ -146,8 +146,8 @@ Public Class Form1
         Else
             grid_sql.Columns("Zaznacz").HeaderText = "Usuń"
         End If
-        grid_sql.Columns("pd_LicEmail").ReadOnly = True
-        grid_sql.Columns("pd_LicEmail").Visible = False
+        grid_sql.Columns("pd_licEmail").ReadOnly = True
+        grid_sql.Columns("pd_licEmail").Visible = False
         grid_sql.Columns("nazwa_podmiotu").ReadOnly = True
         grid_sql.Columns("nazwa_podmiotu").Visible = True
         grid_sql.Columns("nazwa_podmiotu").HeaderText = "Nazwa bazy"
@@ -168,8 +168,8 @@ Public Class Form1
         grid_sql.Columns("pd_NIPUE").Visible = False
         grid_sql.Columns("adr_nip").ReadOnly = True
         grid_sql.Columns("adr_nip").Visible = False
-        grid_sql.Columns("pd_typKsiegowosci").ReadOnly = True
-        grid_sql.Columns("pd_typKsiegowosci").Visible = False
+        grid_sql.Columns("pd_TypKsiegowosci").ReadOnly = True
+        grid_sql.Columns("pd_TypKsiegowosci").Visible = False
         grid_sql.Columns("pd_Wersja").ReadOnly = True
         grid_sql.Columns("pd_Wersja").Visible = True
         grid_sql.Columns("pd_Wersja").HeaderText = "Wersja bazy"

@@ -7,7 +7,7 @@ Imports System.Net
 Imports System.Net.Sockets
 Imports System.Threading
 
-Module Program
+Public Module Program
 
     Sub Main(ByVal args() As String)
         If args.Length < 3 Then
