@@ -491,6 +491,11 @@ Public Class Form1
     End Sub
 
     Private Sub Label4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Label4.Click
-        Process.Start("http://www.vendor.example")
+        Try
+            Process.Start("http://www.vendor.example")
+        Catch ex As System.ComponentModel.Win32Exception
+            ' Mono 6 nie otwiera adresu sam; przekazujemy go przeglądarce przez xdg-open.
+            Process.Start("xdg-open", "http://www.vendor.example")
+        End Try
     End Sub
 End Class

@@ -1,4 +1,4 @@
-' Jobs 1, 2, 3, 6 and 8: the window, its login fields, the action choice and the about box.
+' Jobs 1, 2, 3, 6, 8 and 10: the window, its login fields, the action choice, the about box and the vendor's page.
 Public Class Form1Testy
 
     <Fact>
@@ -76,6 +76,29 @@ Public Class Form1Testy
             Assert.Contains(Form1.licnazwa, okna(0))
             Assert.False(Application.OpenForms.OfType(Of fm_about)().Any())
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub RedLabel_HandsVendorsPageToBrowser()
+        ' A stand-in xdg-open first on PATH records the address it is given.
+        Dim katalog As String = NowyKatalog()
+        Dim zapis As String = Path.Combine(katalog, "adres")
+        File.WriteAllText(Path.Combine(katalog, "xdg-open"), "#!/bin/sh" & vbLf & "echo ""$1"" > '" & zapis & "'" & vbLf)
+        Process.Start("chmod", "+x """ & Path.Combine(katalog, "xdg-open") & """").WaitForExit()
+        Dim sciezka As String = Environment.GetEnvironmentVariable("PATH")
+        Environment.SetEnvironmentVariable("PATH", katalog & ":" & sciezka)
+        Try
+            Using f As Form1 = Otworz()
+                GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(K(Of Label)(f, "Label4"), {EventArgs.Empty})
+                For proba As Integer = 1 To 50
+                    If File.Exists(zapis) AndAlso File.ReadAllText(zapis) <> "" Then Exit For
+                    Threading.Thread.Sleep(100)
+                Next
+                Assert.Equal("http://www.vendor.example", File.ReadAllText(zapis).Trim())
+            End Using
+        Finally
+            Environment.SetEnvironmentVariable("PATH", sciezka)
+        End Try
     End Sub
 
 End Class
