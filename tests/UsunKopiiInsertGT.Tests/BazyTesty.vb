@@ -32,7 +32,7 @@ Public Class BazyTesty
     End Sub
 
     <Fact>
-    Public Sub Login_WithoutServerOrWithWrongPassword_ListsNothing()
+    Public Sub Login_WithoutServerWrongPasswordOrWindowsAuth_ListsNothing()
         Using f As Form1 = Otworz()
             Assert.Empty(Zaloguj(f, "", "sa", "Haslo123"))
             Assert.Equal("Uzupełnij dane do logowania", Podpowiedz(f))
@@ -40,7 +40,13 @@ Public Class BazyTesty
             Assert.Single(okna)
             Assert.Contains("Błąd pobierania listy podmiotów", okna(0))
             Assert.Contains("Login failed for user 'sa'", okna(0))
+            K(Of CheckBox)(f, "sqlauth").Checked = True
+            okna = Zaloguj(f, serwerSql, "", "")
+            Assert.Single(okna)
+            Assert.Contains("Błąd pobierania listy podmiotów", okna(0))
             Assert.Empty(Wiersze(f))
+            K(Of Button)(f, "Button_generuj").PerformClick()
+            Assert.Equal("Nie ma co robić....", Podpowiedz(f))
         End Using
     End Sub
 
