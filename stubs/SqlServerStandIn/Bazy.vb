@@ -70,54 +70,57 @@ Public Class Bazy
 
     ' Polecenie programu; wynik albo błąd trafia do odpowiedzi, zakończonej DONE (0xFD) lub DONEPROC (0xFE).
     Sub Wykonaj(ByVal sql As String, ByVal parametry As Dictionary(Of String, String), ByVal baza As String, ByVal odp As Tokeny, ByVal koniec As Byte)
-        sql = sql.Trim()
         Try
-            Dim m As Match = Regex.Match(sql, "^EXEC(?:UTE)?\s+(?:master\.dbo\.)?sp_detach_db\s+@dbname\s*=\s*(.+)$", RegexOptions.IgnoreCase)
-            If Regex.IsMatch(sql, "^(EXEC(UTE)?\s+)?sp_databases$", RegexOptions.IgnoreCase) Then
-                Dim t As New Tabela
-                t.Nazwy.AddRange({"DATABASE_NAME", "DATABASE_SIZE", "REMARKS"})
-                t.Typy.AddRange({"s", "i", "s"})
-                For Each b As String In Lista()
-                    Dim plik As String = Path.Combine(Katalog, b)
-                    t.Wiersze.Add({b, If(File.Exists(plik), CInt((New FileInfo(plik).Length + 1023) \ 1024), 0), DBNull.Value})
-                Next
+            Dim t As Tabela = Uruchom(sql.Trim(), parametry, baza)
+            If t IsNot Nothing Then
                 odp.Wynik(t)
                 odp.Done(koniec, &H10, &HC1, t.Wiersze.Count)
-                Return
-            ElseIf m.Success Then
-                Dim nazwa As String = m.Groups(1).Value.Trim()
-                nazwa = If(nazwa.StartsWith("@"), If(parametry IsNot Nothing AndAlso parametry.ContainsKey(nazwa), parametry(nazwa), Nothing), CStr(Wartosc(nazwa, Nothing)))
-                Dim b As String = If(nazwa Is Nothing, Nothing, Znajdz(nazwa))
-                If b Is Nothing Then Throw New BladSql(15010, 16, "The database '" & nazwa & "' does not exist. Supply a valid database name. To see available databases, use sys.databases.")
-                If Nazwy.Equals(b, "master") Then Throw New BladSql(7940, 16, "System databases master, model, msdb, and tempdb cannot be detached.")
-                Dim odlaczone As String = Path.Combine(Katalog, "odlaczone")
-                Directory.CreateDirectory(odlaczone)
-                File.Delete(Path.Combine(odlaczone, b))
-                File.Move(Path.Combine(Katalog, b), Path.Combine(odlaczone, b))
             Else
-                m = Regex.Match(sql, "^DROP\s+DATABASE\s+(?:\[((?:[^\]]|\]\])+)\]|(\w+))$", RegexOptions.IgnoreCase)
-                If m.Success Then
-                    Dim nazwa As String = If(m.Groups(1).Success, m.Groups(1).Value.Replace("]]", "]"), m.Groups(2).Value)
-                    Dim b As String = Znajdz(nazwa)
-                    If b Is Nothing Then Throw New BladSql(3701, 11, "Cannot drop the database '" & nazwa & "', because it does not exist or you do not have permission.")
-                    If Nazwy.Equals(b, "master") Then Throw New BladSql(3708, 16, "Cannot drop the database 'master' because it is a system database.")
-                    File.Delete(Path.Combine(Katalog, b))
-                Else
-                    Dim t As Tabela = Polecenie(sql, Wczytaj(baza))
-                    If t IsNot Nothing Then
-                        odp.Wynik(t)
-                        odp.Done(koniec, &H10, &HC1, t.Wiersze.Count)
-                        Return
-                    End If
-                End If
+                If koniec = &HFE Then odp.Bajty(&H79, 0, 0, 0, 0) ' RETURNSTATUS 0
+                odp.Done(koniec, 0, &HE0, 0)
             End If
-            If koniec = &HFE Then odp.Bajty(&H79, 0, 0, 0, 0) ' RETURNSTATUS 0
-            odp.Done(koniec, 0, &HE0, 0)
         Catch ex As BladSql
             odp.Blad(ex.Numer, 1, ex.Klasa, ex.Message)
             odp.Done(koniec, 2, 0, 0)
         End Try
     End Sub
+
+    ' sp_databases, sp_detach_db, DROP DATABASE albo zapytanie; Nothing, gdy polecenie nie zwraca wierszy.
+    Function Uruchom(ByVal sql As String, ByVal parametry As Dictionary(Of String, String), ByVal baza As String) As Tabela
+        If Regex.IsMatch(sql, "^(EXEC(UTE)?\s+)?sp_databases$", RegexOptions.IgnoreCase) Then
+            Dim t As New Tabela
+            t.Nazwy.AddRange({"DATABASE_NAME", "DATABASE_SIZE", "REMARKS"})
+            t.Typy.AddRange({"s", "i", "s"})
+            For Each b As String In Lista()
+                Dim plik As String = Path.Combine(Katalog, b)
+                t.Wiersze.Add({b, If(File.Exists(plik), CInt((New FileInfo(plik).Length + 1023) \ 1024), 0), DBNull.Value})
+            Next
+            Return t
+        End If
+        Dim m As Match = Regex.Match(sql, "^EXEC(?:UTE)?\s+(?:master\.dbo\.)?sp_detach_db\s+@dbname\s*=\s*(.+)$", RegexOptions.IgnoreCase)
+        If m.Success Then
+            Dim nazwa As String = m.Groups(1).Value.Trim()
+            nazwa = If(nazwa.StartsWith("@"), If(parametry IsNot Nothing AndAlso parametry.ContainsKey(nazwa), parametry(nazwa), Nothing), CStr(Wartosc(nazwa, Nothing)))
+            Dim b As String = If(nazwa Is Nothing, Nothing, Znajdz(nazwa))
+            If b Is Nothing Then Throw New BladSql(15010, 16, "The database '" & nazwa & "' does not exist. Supply a valid database name. To see available databases, use sys.databases.")
+            If Nazwy.Equals(b, "master") Then Throw New BladSql(7940, 16, "System databases master, model, msdb, and tempdb cannot be detached.")
+            Dim odlaczone As String = Path.Combine(Katalog, "odlaczone")
+            Directory.CreateDirectory(odlaczone)
+            File.Delete(Path.Combine(odlaczone, b))
+            File.Move(Path.Combine(Katalog, b), Path.Combine(odlaczone, b))
+            Return Nothing
+        End If
+        m = Regex.Match(sql, "^DROP\s+DATABASE\s+(?:\[((?:[^\]]|\]\])+)\]|(\w+))$", RegexOptions.IgnoreCase)
+        If m.Success Then
+            Dim nazwa As String = If(m.Groups(1).Success, m.Groups(1).Value.Replace("]]", "]"), m.Groups(2).Value)
+            Dim b As String = Znajdz(nazwa)
+            If b Is Nothing Then Throw New BladSql(3701, 11, "Cannot drop the database '" & nazwa & "', because it does not exist or you do not have permission.")
+            If Nazwy.Equals(b, "master") Then Throw New BladSql(3708, 16, "Cannot drop the database 'master' because it is a system database.")
+            File.Delete(Path.Combine(Katalog, b))
+            Return Nothing
+        End If
+        Return Polecenie(sql, Wczytaj(baza))
+    End Function
 
     ' "IF EXISTS(zapytanie) polecenie [else polecenie]" albo "select ...".
     Function Polecenie(ByVal sql As String, ByVal tabele As Dictionary(Of String, List(Of Dictionary(Of String, Object)))) As Tabela
