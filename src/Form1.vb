@@ -113,13 +113,14 @@ Public Class Form1
                             row.ItemArray = licencja_insert_tab.Rows(0).ItemArray
                             podmioty.Rows.Add(row)
                         Catch ex As Exception
-
+                            blad = True
                         End Try
                     End If
                     ' The pd_licEmail column is overwritten with the SQL database name from
                     ' sp_databases. Button_generuj_Click drops or detaches by this column, not by
-                    ' nazwa_podmiotu, so it must hold the real database name.
-                    podmioty.Rows(podmioty.Rows.Count - 1)("pd_licEmail") = tab_row.Item(0)
+                    ' nazwa_podmiotu, so it must hold the real database name. A row that could not
+                    ' be copied is left out, and the previous row keeps its name.
+                    If Not blad Then podmioty.Rows(podmioty.Rows.Count - 1)("pd_licEmail") = tab_row.Item(0)
                 End If
             End If
             licencja_insert_tab.Dispose()
@@ -325,6 +326,12 @@ Public Class Form1
             tipshow(bt_Zaznacz, "Najpierw muszą być podmioty....")
             Exit Sub
         End If
+        Try
+            Regex.IsMatch("", txwersja) : Regex.IsMatch("", txkzw)
+        Catch ex As ArgumentException
+            tipshow(bt_Zaznacz, "Błędny wzorzec: " & ex.Message)
+            Exit Sub
+        End Try
         For Each row As DataRow In podmioty.Rows
             sel_wart = False
             ' Every row is cleared first, so repeated clicks do not keep earlier selections.
@@ -332,8 +339,8 @@ Public Class Form1
             nazwa_bazy = row("nazwa_podmiotu").ToString.Trim
             nazwa_var = row("pd_Wersja").ToString.Trim
             ' Both text boxes are regular expressions, not plain text. For example, "1.0" also
-            ' matches "1x0", and an invalid pattern makes Regex throw ArgumentException. An empty
-            ' box matches everything.
+            ' matches "1x0"; an invalid pattern is reported above and nothing is ticked or cleared.
+            ' An empty box matches everything.
             If txwersja.Length > 0 Then
                 If Regex.IsMatch(nazwa_var, txwersja) = True Then
                     sel_wart = True

@@ -321,6 +321,7 @@ Public Class Wspolne_RALSAZA
         If sql_select(myconn, True, dt01, "SELECT ido_nazwa FROM [dbo].[ins_ident] WHERE ido_nazwa='" + str2sql(tabela.Trim) + "'", "Bład sprawdzania istnienia wpisu w tabeli ID", trans) Then
             If dt01.Rows.Count = 0 Then
                 Dim sql0 As String = "INSERT INTO [dbo].[ins_ident] (ido_wartosc, ido_nazwa, ido_minIdValue) VALUES (1, '" + str2sql(tabela.Trim) + "', 0)"
+                sql_exec(myconn, True, sql0, "Bład dodawania wpisu w tabeli ID", trans)
             End If
         End If
 

@@ -60,6 +60,11 @@ Public Class BazyTesty
             K(Of TextBox)(f, "tx_wersja").Text = "^1\.3"
             K(Of Button)(f, "bt_Zaznacz").PerformClick()
             Assert.Equal({"False", "False", "True", "True", "False"}, Wiersze(f).Select(Function(w) w.Split("|"c)(3)))
+            ' An invalid pattern is reported and leaves the ticks as they were.
+            K(Of TextBox)(f, "tx_kopia_z_wersji").Text = "ABC("
+            K(Of Button)(f, "bt_Zaznacz").PerformClick()
+            Assert.StartsWith("Błędny wzorzec", Podpowiedz(f))
+            Assert.Equal({"False", "False", "True", "True", "False"}, Wiersze(f).Select(Function(w) w.Split("|"c)(3)))
         End Using
     End Sub
 
