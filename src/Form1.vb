@@ -266,7 +266,13 @@ Public Class Form1
             Dim c As New SqlConnection("server=" & sqlsrv.Text.Trim & ";" & _
                                                 IIf(sqlauth.Checked, "Integrated Security=SSPI", "uid=" & sqllogin.Text.Trim & ";pwd=" & sqlpasswd.Text.Trim) & _
            ";Connection Timeout=0;database=" & "")
-            c.Open()
+            Try
+                c.Open()
+            Catch ex As Exception
+                MsgBox("Błąd połączenia z serwerem. Opis błędu: " & ex.Message, MsgBoxStyle.Information, "Informacja")
+                c.Dispose() : pg1.Hide()
+                Exit Sub
+            End Try
             Dim com As New SqlCommand
             com.Connection = c
             For Each tab_row As DataRow In podmioty.Rows ' Dla każdej bazy

@@ -100,6 +100,13 @@ Public Class BazyTesty
             Assert.Equal({"Firma ABC|ABC Sp. z o.o.|1.40|False", "Firma XYZ kopia z wersji 1.30|XYZ S.A.|1.30|False"}, Wiersze(f))
             Assert.Equal({"ABC", "Magazyn", "XYZ_k130"}, Directory.GetFiles(dane).Select(Function(p) Path.GetFileName(p)).OrderBy(Function(n) n))
             Assert.False(Directory.Exists(Path.Combine(dane, "odlaczone")))
+            ' A password changed after listing: the failed connection is reported and nothing is dropped.
+            K(Of TextBox)(f, "tx_kopia_z_wersji").Text = "XYZ"
+            K(Of Button)(f, "bt_Zaznacz").PerformClick()
+            K(Of TextBox)(f, "sqlpasswd").Text = "zle"
+            okna = ZOknami(Sub() K(Of Button)(f, "Button_generuj").PerformClick(), DialogResult.Yes)
+            Assert.Contains("Login failed for user 'sa'", okna(1))
+            Assert.True(File.Exists(Path.Combine(dane, "XYZ_k130")))
         End Using
     End Sub
 
