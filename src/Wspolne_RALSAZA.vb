@@ -13,7 +13,7 @@ Public Class Wspolne_RALSAZA
     Public Shared Sub blad(ByVal opis_par As String, Optional ByVal ex As Exception = Nothing, Optional ByVal mycon As SqlConnection = Nothing, Optional ByVal db As String = Nothing)
         If opis_par Is Nothing Then Exit Sub
 
-        MsgBox(blad_opis(opis_par, ex, mycon, db), MsgBoxStyle.Critical, "Zestawienie Sprzedaży dla Subiekta GT".Replace("_", " ").Trim)
+        MsgBox(blad_opis(opis_par, ex, mycon, db), MsgBoxStyle.Critical, Form1.reg_proj.Replace("_", " ").Trim)
 
     End Sub
 
