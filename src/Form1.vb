@@ -73,7 +73,7 @@ Public Class Form1
             ' The percentage is taken before counter is increased. For example, the 4th of 12
             ' databases shows 25. When there are no rows, the loop never runs, so there is no
             ' division by zero.
-            pg1.Value = Int(CDbl(counter) / CDbl(maxcount) * 100)
+            pg1.Value = Int(counter / maxcount * 100)
             pg1.Show()
             pg1.Update()
             pg1.Refresh()
@@ -276,7 +276,7 @@ Public Class Form1
             Dim com As New SqlCommand
             com.Connection = c
             For Each tab_row As DataRow In podmioty.Rows ' Dla każdej bazy
-                pg1.Value = Int(CDbl(counter) / CDbl(maxcount) * 100)
+                pg1.Value = Int(counter / maxcount * 100)
                 pg1.Update()
                 pg1.Show()
                 counter = counter + 1
