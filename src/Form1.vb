@@ -325,7 +325,7 @@ Public Class Form1
         Dim sel_wart As Boolean = False
         Dim txwersja As String = ""
         Dim txkzw As String = ""
-        Dim nazwa_var As String = ""
+        Dim wersja_bazy As String = ""
         txwersja = tx_wersja.Text.Trim
         txkzw = tx_kopia_z_wersji.Text.Trim
         If podmioty.Rows.Count = 0 Then
@@ -343,12 +343,12 @@ Public Class Form1
             ' Every row is cleared first, so repeated clicks do not keep earlier selections.
             row("Zaznacz") = 0
             nazwa_bazy = row("nazwa_podmiotu").ToString.Trim
-            nazwa_var = row("pd_Wersja").ToString.Trim
+            wersja_bazy = row("pd_Wersja").ToString.Trim
             ' Both text boxes are regular expressions, not plain text. For example, "1.0" also
             ' matches "1x0"; an invalid pattern is reported above and nothing is ticked or cleared.
             ' An empty box matches everything.
             If txwersja.Length > 0 Then
-                If Regex.IsMatch(nazwa_var, txwersja) = True Then
+                If Regex.IsMatch(wersja_bazy, txwersja) = True Then
                     sel_wart = True
                 Else
                     sel_wart = False
